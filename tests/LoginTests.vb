@@ -21,7 +21,7 @@ Public Class Site
             Try
                 Open(New CookieContainer())
                 Exit For
-            Catch ex As WebException When Second < 300
+            Catch ex As WebException When Not Server.HasExited And Second < 300
                 Threading.Thread.Sleep(1000)
             End Try
         Next

@@ -1,7 +1,7 @@
 Namespace Passwordstate
     Public Class User
         Public Shared Sub UpdateLastLoginDate(ByVal UserID As String)
-            Common.QueryData("UPDATE UserAccounts SET LastLoginDate = @Now WHERE UserID = @UserID", "@Now", Now.ToString("yyyy-MM-dd HH:mm:ss"), "@UserID", UserID)
+            Common.QueryData("UPDATE UserAccounts SET LastLoginDate = @Now WHERE UserID = @UserID", "@Now", Now, "@UserID", UserID)
         End Sub
     End Class
 End Namespace
