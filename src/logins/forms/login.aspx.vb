@@ -24,9 +24,8 @@ Partial Class logins_forms_login
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         If Page.IsPostBack = False Then
-            ' Session.Timeout is in minutes, so the string converts to 1440 minutes, which is 24
-            ' hours.
-            Session.Timeout = "1440"
+            ' Session.Timeout is in minutes: 1440 minutes is 24 hours.
+            Session.Timeout = 1440
 
             Dim CompiledStyling As String = Environment.NewLine & Passwordstate.Common.ReturnCSSStyling()
 
