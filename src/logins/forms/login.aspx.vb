@@ -42,7 +42,7 @@ Partial Class logins_forms_login
             ' the caller back to the site root.
             If Session("BuildNo") = "" Then Response.Redirect("/")
 
-            'Call the Common File ValidIPAddress Function to check if the accessing user is from a Valid IP Address
+            'Call the Common File IsIpAddressValid Function to check if the accessing user is from a Valid IP Address
             'Check if the accessing user is from a Valid IP Address 
             Dim DeniedIPAuthOption = HttpContext.Current.Session("DeniedIPAuthOption")
 
